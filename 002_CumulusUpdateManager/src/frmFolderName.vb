@@ -1,0 +1,7 @@
+Option Infer Off
+Option Explicit On
+
+
+Public Class frmFolderName
+
+End Class
