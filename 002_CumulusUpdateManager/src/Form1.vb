@@ -140,7 +140,7 @@ Public Class Form1
 
                 If lBytesRead > 0 Then
                     xmetadata = SharedParams.currApp.xcode & "*" & lblNewVer.Text & "*" & strFilename & "*" & iter.ToString.PadLeft(5, "0") & Extension & "@"
-                    Strdata = xmetadata & "¬" & Base64Encode(System.Text.Encoding.Default.GetString(data))
+                    Strdata = xmetadata & "¬" & Base64Encode(System.Text.Encoding.Default.GetString(data, 0, lBytesRead))
                     Dim strFilenamenoMetadata = strFilename & "¬" & iter.ToString.PadLeft(3, "0") & Extension.ToString
                     Packets.Add(strFilenamenoMetadata)
 
@@ -219,7 +219,7 @@ Public Class Form1
 
         Else
             lblVersion.Text = "N/A"
-            lblNewVer.Text = "N/A"
+            lblNewVer.Text = "1.0.0"
             txtVersionType.SelectedIndex = 0
         End If
         pnlApp.Enabled = True
@@ -352,6 +352,7 @@ Public Class Form1
         Dim finalfile As FileStream = Nothing
 
         inputfilelist = Directory.GetFiles(inputfoldername1, "*.cdxf")
+        Array.Sort(inputfilelist)
 
         For Each s As String In inputfilelist
 
@@ -373,7 +374,7 @@ Public Class Form1
 
             Dim byteread As Integer = 0
             Dim buffer(1023) As Byte
-            Dim fs As FileStream = New FileStream(s, FileMode.OpenOrCreate, FileAccess.Read)
+            Dim fs As FileStream = New FileStream(s.Replace(".cdxf", ""), FileMode.OpenOrCreate, FileAccess.Read)
             byteread = fs.Read(buffer, 0, 1024)
             Do While (byteread > 0)
                 finalfile.Write(buffer, 0, byteread)
@@ -501,7 +502,7 @@ Public Class Form1
 
 
     Private Sub txtVersionType_SelectedIndexChanged(sender As Object, e As EventArgs) Handles txtVersionType.SelectedIndexChanged
-        Dim currentVerParts = lblVersion.Text.Split(".")
+        Dim currentVerParts = lblVersion.Text.Replace("N/A", "0.0.0").Split(".")
         Dim major = CInt(currentVerParts(0))
         Dim minor = CInt(currentVerParts(1))
         Dim build = CInt(currentVerParts(2))
@@ -647,7 +648,7 @@ Public Class Form1
             lblStatus.Text = "Unpacking packet " & i & " of " & allfiles2.Count
             Dim contentParts = File.ReadAllText(entry).Split("|")
             File.WriteAllText(entry, contentParts(1), System.Text.Encoding.UTF8)
-            Dim newFilePath = entry.Replace(".cdxf", ".zip")
+            Dim newFilePath = entry.Replace(".cdxf", "")
             Dim fileContents = Base64Decode(File.ReadAllText(entry))
             Dim x() As Byte
             x = System.Text.Encoding.Default.GetBytes(fileContents)

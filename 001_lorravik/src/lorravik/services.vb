@@ -1,5 +1,5 @@
 Imports System.Net
-Imports System.Web
+Imports HttpUtility = System.Web.HttpUtility
 
 Namespace lorravik
 Public Class services
