@@ -56,10 +56,11 @@ Namespace System.Windows.Forms
 
     Public Class RibbonPanel
         Inherits GroupBox
-        Private ReadOnly row As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoSize = True, .WrapContents = False}
+        Private ReadOnly row As New FlowLayoutPanel With {.Location = New Point(3, 16), .AutoSize = True, .WrapContents = False}
 
         Public Sub New()
             AutoSize = True
+            AutoSizeMode = AutoSizeMode.GrowAndShrink
             Controls.Add(row)
         End Sub
 
