@@ -67,6 +67,12 @@ Public Class ManagerTests
         Return Dialogs.Click(DialogResult.OK)
     End Function
 
+    ' Puts a file of the given size into Build\<app>.
+    Private Sub AddToBuild(app As String, name As String, size As Integer)
+        Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(home, "Build", app, name)))
+        File.WriteAllBytes(Path.Combine(home, "Build", app, name), Random(size))
+    End Sub
+
     Private Function Random(size As Integer) As Byte()
         Dim bytes(size - 1) As Byte
         Call New Random(size).NextBytes(bytes)
@@ -115,8 +121,7 @@ Public Class ManagerTests
     <Fact>
     Public Sub SelectingAnAppShowsItsFilesAndVersions()
         StandIn.Publish("ALPHA01", "1.2.3")
-        Directory.CreateDirectory(Path.Combine(home, "Build", "Alpha Tool", "data"))
-        File.WriteAllBytes(Path.Combine(home, "Build", "Alpha Tool", "data", "a.bin"), Random(2048))
+        AddToBuild("Alpha Tool", Path.Combine("data", "a.bin"), 2048)
         Open()
 
         SelectApp("Beta Tool")
@@ -151,7 +156,7 @@ Public Class ManagerTests
     <Fact>
     Public Sub VersionTypeGivesTheNextVersion()
         StandIn.Publish("ALPHA01", "1.2.3")
-        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(home, "Build", "Alpha Tool")).FullName, "a.txt"), "a")
+        AddToBuild("Alpha Tool", "a.txt", 1)
         Open()
         SelectApp("Alpha Tool")
         For Each pair In {({"Major", "2.0.0"}), ({"Minor", "1.3.0"}), ({"Build", "1.2.4"})}
@@ -173,6 +178,7 @@ Public Class ManagerTests
         form.FolderBrowserDialog1.SelectedPath = source
         Click(form.btnAdd, OK())
         Assert.Equal("logo", File.ReadAllText(Path.Combine(app, "assets", "logo.txt")))
+        Assert.Equal("1.0.0", form.lblNewVer.Text)
 
         Click(form.btnAddFile, Sub(dialog)
                                    Dim field = Function(name As String) GetType(FileDialog).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form.OpenFileDialog1)
@@ -198,7 +204,7 @@ Public Class ManagerTests
     <Fact>
     Public Sub PublishPushesTheNewVersionAndRemovesThePreviousOne()
         StandIn.Publish("ALPHA01", "1.0.0")
-        File.WriteAllBytes(Path.Combine(Directory.CreateDirectory(Path.Combine(home, "Build", "Alpha Tool")).FullName, "app.bin"), Random(700 * 1024))
+        AddToBuild("Alpha Tool", "app.bin", 700 * 1024)
         Open()
         SelectApp("Alpha Tool")
         Assert.Equal(2, Click(form.btnPublish, Yes(), OK()).Count)
@@ -209,7 +215,7 @@ Public Class ManagerTests
 
     <Fact>
     Public Sub PublishRefusesAZipOver50MB()
-        File.WriteAllBytes(Path.Combine(Directory.CreateDirectory(Path.Combine(home, "Build", "Beta Tool")).FullName, "big.bin"), Random(51 * 1024 * 1024))
+        AddToBuild("Beta Tool", "big.bin", 51 * 1024 * 1024)
         Open()
         SelectApp("Beta Tool")
         Assert.StartsWith("File size is too large to upload to server.", Click(form.btnPublish, Yes(), OK())(1))
@@ -220,7 +226,8 @@ Public Class ManagerTests
     Public Sub TestUpdateJoinsThePublishedZip()
         Dim log = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Environment.SetEnvironmentVariable("EXPLORER_LOG", log)
-        File.WriteAllBytes(Path.Combine(Directory.CreateDirectory(Path.Combine(home, "Build", "Beta Tool")).FullName, "app.bin"), Random(1500 * 1024 + 2))
+        ' A zip of five packets, the last one shorter than the others.
+        AddToBuild("Beta Tool", "app.bin", 2200 * 1024 + 2)
         Open()
         SelectApp("Beta Tool")
         Click(form.btnPublish, Yes(), OK())
@@ -241,7 +248,7 @@ Public Class ManagerTests
     <Fact>
     Public Sub RemoveAppRemovesTheCurrentVersionOnce()
         StandIn.Publish("ALPHA01", "1.4.0")
-        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(home, "Build", "Alpha Tool")).FullName, "a.txt"), "a")
+        AddToBuild("Alpha Tool", "a.txt", 1)
         Open()
         SelectApp("Alpha Tool")
         Assert.Equal({"Are you sure you want to remove the current version of this app from the update database?", "Application successfully removed"}, Click(form.btnRemoveApp, Yes(), OK()))
