@@ -33,16 +33,10 @@ Public Module StandInServer
         listener.Start()
         Dim worker As New Thread(Sub()
                                      While listener.IsListening
-                                         Dim context As HttpListenerContext
-                                         Try
-                                             context = listener.GetContext()
-                                         Catch ex As HttpListenerException
-                                             Exit While
-                                         End Try
+                                         Dim context As HttpListenerContext = listener.GetContext()
                                          Dim answer As Byte() = Encoding.UTF8.GetBytes(Respond(context.Request))
                                          context.Response.ContentType = "text/plain; charset=utf-8"
                                          context.Response.ContentLength64 = answer.Length
-                                         context.Response.KeepAlive = False
                                          context.Response.OutputStream.Write(answer, 0, answer.Length)
                                          context.Response.Close()
                                      End While
