@@ -2,9 +2,8 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Xunit
 
+' The forms share Mono's one display connection: one test at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
-
 
 ' Answers the modal dialogs that a test's code opens, in the order given, and records what each said
 ' (a message box's text, else the dialog's title).

@@ -22,13 +22,13 @@ Public Module StandIn
         Return Ask("products/updates/update.php?action=info&appid=" & appid).Split("@"c).Where(Function(entry) entry.Contains("|")).Select(Function(entry) entry.Split("*"c)(2)).ToArray()
     End Function
 
-    ' Leaves on the update server only the given version of an app, as one packet of the given bytes.
-    Public Sub Publish(appid As String, version As String, Optional content As Byte() = Nothing)
+    ' Leaves on the update server only the given version of an app (a one-byte packet), or none.
+    Public Sub Publish(appid As String, version As String)
         For Each old In Versions(appid)
             Ask("products/updates/update.php?action=remove&appid=" & appid & "&version=" & old)
         Next
         If version Is Nothing Then Return
         Ask("products/updates/update.php?action=push", "appid=" & appid & "&username=demo.user&isactive=true&newversion=" & version &
-            "&xdata=" & appid & "*" & version & "*" & appid & "_patch*00000.zip@¬" & Convert.ToBase64String(If(content, {0})))
+            "&xdata=" & appid & "*" & version & "*" & appid & "_patch*00000.zip@¬AA==")
     End Sub
 End Module
