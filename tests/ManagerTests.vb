@@ -104,17 +104,20 @@ Public Class ManagerTests
     Public Sub RememberMeKeepsThePasswordAndTheEyeShowsIt()
         Open(remember:=True)
         Assert.Equal("demo.pass", CumulusUpdateManager.My.MySettings.Default.passw)
+        ' What the dialog shows is read there and checked here, where a failed check fails the test.
+        Dim shown As New List(Of String)
         Click(form.btnLogin, Sub(dialog)
                                  Dim login = DirectCast(dialog, frmLogin)
-                                 Assert.Equal("demo.pass", login.txtPassw.Text)
                                  Dim onClick = GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                 shown.Add(login.txtPassw.Text & "|" & AscW(login.txtPassw.PasswordChar))
                                  onClick.Invoke(login.btnPassVis, {EventArgs.Empty})
-                                 Assert.Equal(ChrW(0), login.txtPassw.PasswordChar)
+                                 shown.Add(login.txtPassw.Text & "|" & AscW(login.txtPassw.PasswordChar))
                                  onClick.Invoke(login.btnPassVis, {EventArgs.Empty})
-                                 Assert.Equal("•"c, login.txtPassw.PasswordChar)
+                                 shown.Add(login.txtPassw.Text & "|" & AscW(login.txtPassw.PasswordChar))
                                  login.cbMems.Checked = False
                                  login.btnLogin.PerformClick()
                              End Sub)
+        Assert.Equal({"demo.pass|8226", "demo.pass|0", "demo.pass|8226"}, shown)
         Assert.Equal("", CumulusUpdateManager.My.MySettings.Default.passw)
     End Sub
 
