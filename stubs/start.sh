@@ -4,7 +4,7 @@
 # this machine; the update manager on a virtual display when there is none.
 set -euo pipefail
 root=$(cd "$(dirname "$0")/.." && pwd)
-export LANG=en_US.ISO-8859-1 MONO_IOMAP=all PATH="$root/stubs/explorer:$PATH"
+export LANG=C.UTF-8 MONO_IOMAP=all PATH="$root/stubs/explorer:$PATH"
 dotnet build "$root/stubs/Server/Server.vbproj" -nologo -v q -clp:NoSummary
 (cd "$root/stubs/Server/bin/Debug/net48" && exec mono StandInServer.exe) &
 server=$!

@@ -1,4 +1,6 @@
 Imports System.IO
+Imports System.Net
+Imports System.Threading.Tasks
 Imports lorravik
 Imports System.Windows.Forms
 Imports Xunit
@@ -48,5 +50,29 @@ Public Class LibraryTests
         Assert.NotEqual("Success!", answer)
         Assert.NotEmpty(answer)
         Assert.Empty(Directory.GetFileSystemEntries(folder))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateCheckFindsNoVersionWhenTheServiceIsDownOrAnswersWithoutOne()
+        Dim down As New HttpListener()
+        down.Prefixes.Add("http://127.0.0.1:18081/")
+        down.Start()
+        Dim answering = Task.Run(Sub()
+                                     Dim context = down.GetContext()
+                                     Dim page = Text.Encoding.UTF8.GetBytes("Service Unavailable")
+                                     context.Response.OutputStream.Write(page, 0, page.Length)
+                                     context.Response.Close()
+                                 End Sub)
+        Try
+            StandIn.PointAt("http://127.0.0.1:18081/")
+            ' An error page, then nothing listening.
+            Assert.Equal("N/A", New CumulusUpdate("ALPHA01").returnCurrentWebVersion())
+            down.Stop()
+            Assert.Equal("N/A", New CumulusUpdate("ALPHA01").returnCurrentWebVersion())
+        Finally
+            StandIn.PointAt(Nothing)
+            down.Close()
+        End Try
+        answering.Wait()
     End Sub
 End Class

@@ -88,6 +88,20 @@ Public Class ManagerTests
     End Sub
 
     <Fact>
+    Public Sub StartUpAndLoginWithTheServerDownShowTheError()
+        StandIn.PointAt("http://127.0.0.1:18081/")
+        Try
+            Dim seen = Open().Seen
+            Assert.Equal("Cumulus Update Manager - ver 1.0.0", form.Text)
+            Assert.Equal(3, seen.Count)
+            Assert.Contains("Connect", seen(1))
+            Assert.Equal("Wrong credentials.", seen(2))
+        Finally
+            StandIn.PointAt(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LoginListsTheAccountsAppsOrRefusesAWrongPassword()
         Assert.Equal({"Login", "Wrong credentials."}, Open("wrong").Seen)
         Assert.Empty(form.txtApp.Items)
@@ -103,7 +117,9 @@ Public Class ManagerTests
     <Fact>
     Public Sub RememberMeKeepsThePasswordAndTheEyeShowsIt()
         Open(remember:=True)
-        Assert.Equal("demo.pass", CumulusUpdateManager.My.MySettings.Default.passw)
+        ' Kept, but not as plain text.
+        Assert.NotEmpty(CumulusUpdateManager.My.MySettings.Default.passw)
+        Assert.DoesNotContain("demo.pass", CumulusUpdateManager.My.MySettings.Default.passw)
         ' What the dialog shows is read there and checked here, where a failed check fails the test.
         Dim shown As New List(Of String)
         Click(form.btnLogin, Sub(dialog)
@@ -246,6 +262,20 @@ Public Class ManagerTests
         Next
         ' Mono hands the arguments on as a shell would, so the backslash before the file name is lost.
         Assert.Equal("/select," & Path.Combine(home, "Beta Tool") & "Beta Tool_patch.zip", File.ReadAllText(log).Trim())
+    End Sub
+
+    <Fact>
+    Public Sub TestUpdateWorksWhereTheAppWasNotPublished()
+        StandIn.Publish("ALPHA01", "1.2.3")
+        AddToBuild("Alpha Tool", "a.txt", 1)
+        Open()
+        SelectApp("Alpha Tool")
+        Assert.Equal({"Files successfully merged!"}, Click(form.btnTestUpdate, OK()))
+        Assert.Equal({CByte(0)}, File.ReadAllBytes(Path.Combine(home, "Alpha Tool", "ALPHA01_patch.zip")))
+
+        ' An app with no version on the server has nothing to join.
+        SelectApp("Beta Tool")
+        Assert.Empty(Click(form.btnTestUpdate))
     End Sub
 
     <Fact>

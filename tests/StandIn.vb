@@ -1,9 +1,11 @@
 Imports System.Configuration
 Imports System.Net
+Imports System.Reflection
 
 ' The stand-in server, started once in this process, and what the tests ask it directly.
 Public Module StandIn
     Private ReadOnly server As New Lazy(Of HttpListener)(AddressOf StandInServer.Start)
+    Private ReadOnly serverAddress As String = ConfigurationManager.AppSettings("StandInServer")
 
     Public Sub Start()
         Dim started As HttpListener = server.Value
@@ -16,6 +18,14 @@ Public Module StandIn
             Return If(form Is Nothing, client.DownloadString(address), client.UploadString(address, form))
         End Using
     End Function
+
+    ' Sends the programs' requests to another address; Nothing sends them to the stand-in again.
+    ' (Mono builds the appSettings at each call from the config it read once: that one is changed.)
+    Public Sub PointAt(other As String)
+        Dim system As Object = GetType(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim config = DirectCast(system.GetType().GetProperty("Configuration", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(system), Configuration)
+        config.AppSettings.Settings("StandInServer").Value = If(other, serverAddress)
+    End Sub
 
     ' The versions of an app on the update server, oldest first.
     Public Function Versions(appid As String) As String()

@@ -1,12 +1,13 @@
 #!/usr/bin/env bash
 # Builds every part (the tests' project pulls in the library, the update manager and the stand-ins;
 # the example is built beside it) and runs all tests under Mono with xunit's console runner, on a
-# virtual display when there is none. Ends with the line "N passed, N failed".
+# virtual display when there is none, in a UTF-8 locale (so Encoding.Default is not the Windows code
+# page that the packets use). Ends with the line "N passed, N failed".
 set -uo pipefail
 cd "$(dirname "$0")"
 dotnet build ../001_lorravik/example/Example.vbproj -nologo -v q -clp:NoSummary || exit 1
 dotnet build Tests.vbproj -nologo -v q -clp:NoSummary || exit 1
-export LANG=en_US.ISO-8859-1 MONO_IOMAP=all PATH="$PWD/../stubs/explorer:$PATH"
+export LANG=C.UTF-8 MONO_IOMAP=all PATH="$PWD/../stubs/explorer:$PATH"
 cd bin/Debug/net48
 display=(); [ -n "${DISPLAY:-}" ] || display=(xvfb-run -a)
 "${display[@]}" mono xunit.console.exe Tests.dll 2>&1 | tee xunit.log

@@ -39,7 +39,7 @@ Public Class Form1
                     startInfo.Arguments = """" & str_a & """" & " " & """" & str_b & """" & " " & """" & str_c & """" & " " & """" & str_d & """" & " " & """" & webVersion & """"
                     Process.Start(startInfo)
 
-                    Me.Close()
+                    End
                 End If
             End If
         End If
@@ -140,7 +140,7 @@ Public Class Form1
 
                 If lBytesRead > 0 Then
                     xmetadata = SharedParams.currApp.xcode & "*" & lblNewVer.Text & "*" & strFilename & "*" & iter.ToString.PadLeft(5, "0") & Extension & "@"
-                    Strdata = xmetadata & "¬" & Base64Encode(System.Text.Encoding.Default.GetString(data, 0, lBytesRead))
+                    Strdata = xmetadata & "¬" & Base64Encode(System.Text.Encoding.GetEncoding(1252).GetString(data, 0, lBytesRead))
                     Dim strFilenamenoMetadata = strFilename & "¬" & iter.ToString.PadLeft(3, "0") & Extension.ToString
                     Packets.Add(strFilenamenoMetadata)
 
@@ -162,7 +162,7 @@ Public Class Form1
         request.Method = "POST"
 
         Using wr = New StreamWriter(request.GetRequestStream())
-            Dim requestcontent = String.Format("appid={0}&username={1}&xdata={2}&isactive={3}&newversion={4}", appid, SharedParams.username, xdata, isactive, lblNewVer.Text)
+            Dim requestcontent = String.Format("appid={0}&username={1}&xdata={2}&isactive={3}&newversion={4}", Net.WebUtility.UrlEncode(appid), Net.WebUtility.UrlEncode(SharedParams.username), Net.WebUtility.UrlEncode(xdata), Net.WebUtility.UrlEncode(isactive), Net.WebUtility.UrlEncode(lblNewVer.Text))
             wr.Write(requestcontent)
         End Using
 
@@ -303,9 +303,9 @@ Public Class Form1
 
         Dim response As System.Net.HttpWebResponse = request.GetResponse()
         Dim dataStream = response.GetResponseStream()
-        Dim reader = New StreamReader(dataStream)
-
-        Return reader.ReadToEnd()
+        Using reader = New StreamReader(dataStream)
+            Return reader.ReadToEnd()
+        End Using
 
     End Function
 
@@ -388,7 +388,9 @@ Public Class Form1
 
         Next
 
-
+        If finalfile Is Nothing Then
+            Exit Function
+        End If
         finalfile.Close()
         MsgBox("Files successfully merged!")
 
@@ -494,9 +496,9 @@ Public Class Form1
 
         Dim response As System.Net.HttpWebResponse = request.GetResponse()
         Dim dataStream = response.GetResponseStream()
-        Dim reader = New StreamReader(dataStream)
-
-        Return reader.ReadToEnd()
+        Using reader = New StreamReader(dataStream)
+            Return reader.ReadToEnd()
+        End Using
 
     End Function
 
@@ -615,6 +617,9 @@ Public Class Form1
     Private Sub btnTestUpdate_Click(sender As Object, e As EventArgs) Handles btnTestUpdate.Click
         lblStatus.Text = buildDir & "\" & txtApp.Text & "\" & txtApp.Text & "_patch.zip"
         Dim originalPath As String = lblStatus.Text
+        If Not My.Computer.FileSystem.DirectoryExists(buildDir & "\" & txtApp.Text) Then
+            My.Computer.FileSystem.CreateDirectory(buildDir & "\" & txtApp.Text)
+        End If
         Dim allfiles() As String = Directory.GetFiles(Path.GetDirectoryName(lblStatus.Text), "*.zip")
         For Each strFile In allfiles
             My.Computer.FileSystem.DeleteFile(strFile, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
@@ -651,7 +656,7 @@ Public Class Form1
             Dim newFilePath = entry.Replace(".cdxf", "")
             Dim fileContents = Base64Decode(File.ReadAllText(entry))
             Dim x() As Byte
-            x = System.Text.Encoding.Default.GetBytes(fileContents)
+            x = System.Text.Encoding.GetEncoding(1252).GetBytes(fileContents)
             File.WriteAllBytes(newFilePath, x)
             i = i + 1
         Next
@@ -703,9 +708,9 @@ Public Class Form1
 
         Dim response As System.Net.HttpWebResponse = request.GetResponse()
         Dim dataStream = response.GetResponseStream()
-        Dim reader = New StreamReader(dataStream)
-
-        Return reader.ReadToEnd()
+        Using reader = New StreamReader(dataStream)
+            Return reader.ReadToEnd()
+        End Using
 
     End Function
 End Class

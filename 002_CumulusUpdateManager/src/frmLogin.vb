@@ -55,7 +55,13 @@ Public Class frmLogin
 
     Private Sub frmLogin_Load(sender As Object, e As EventArgs) Handles Me.Load
         txtUser.Text = My.Settings.usrname
-        txtPassw.Text = My.Settings.passw
+        Try
+            txtPassw.Text = If(My.Settings.passw.Length > 0, System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(My.Settings.passw), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser)), "")
+        Catch ex As FormatException
+            txtPassw.Text = ""
+        Catch ex As System.Security.Cryptography.CryptographicException
+            txtPassw.Text = ""
+        End Try
         If My.Settings.passw.Length > 0 Then
             cbMems.Checked = True
         End If
@@ -66,7 +72,7 @@ Public Class frmLogin
         My.Settings.usrname = txtUser.Text
         SharedParams.password = txtPassw.Text
         If cbMems.Checked = True Then
-            My.Settings.passw = txtPassw.Text
+            My.Settings.passw = Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(txtPassw.Text), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
         Else
             My.Settings.passw = ""
         End If
@@ -114,28 +120,36 @@ Public Class frmLogin
     Function Login(ByVal username As String, ByVal password As String) As String
         password = HttpUtility.UrlEncode(password)
         Dim xBase = "https://updates.example/app/api.php?type=get&dataReq=auth&"
-        Dim xParams = "username=" + username + "&password=" + password
+        Dim xParams = "username=" + WebUtility.UrlEncode(username) + "&password=" + password
         Dim xQry = xBase + xParams
         Dim request As HttpWebRequest = CType(System.Net.WebRequest.Create(xQry), HttpWebRequest)
-        Dim responce As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
+        Dim responce As HttpWebResponse
+        Try
+            responce = CType(request.GetResponse(), HttpWebResponse)
+        Catch ex As WebException
+            MsgBox(ex.Message)
+            Return ""
+        End Try
         Dim dataStream As Stream = responce.GetResponseStream()
-        Dim reader As New StreamReader(dataStream)
-        Dim xReturn As String = reader.ReadToEnd()
+        Using reader As New StreamReader(dataStream)
+            Dim xReturn As String = reader.ReadToEnd()
 
-        Return xReturn
+            Return xReturn
+        End Using
 
     End Function
     Function GetApps(ByVal username As String) As String
         Dim xBase = "https://updates.example/app/api.php?type=getApps"
-        Dim xParams = "&dataReq=applist&username=" + username
+        Dim xParams = "&dataReq=applist&username=" + WebUtility.UrlEncode(username)
         Dim xQry = xBase + xParams
         Dim request As HttpWebRequest = CType(System.Net.WebRequest.Create(xQry), HttpWebRequest)
         Dim responce As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
         Dim dataStream As Stream = responce.GetResponseStream()
-        Dim reader As New StreamReader(dataStream)
-        Dim xReturn As String = reader.ReadToEnd()
+        Using reader As New StreamReader(dataStream)
+            Dim xReturn As String = reader.ReadToEnd()
 
-        Return xReturn
+            Return xReturn
+        End Using
     End Function
 
 End Class

@@ -73,13 +73,13 @@ Public Module StandInServer
         Return "0"
     End Function
 
-    ' The form comes unencoded (its base64 keeps its "+"): appid, username, xdata, isactive, newversion,
+    ' The form, URL-encoded as its content type says: appid, username, xdata, isactive, newversion,
     ' with xdata as CODE*VERSION*NAME*NNNNN.ext@¬BASE64.
     Private Function Push(body As String) As String
         Dim form As New Dictionary(Of String, String)
         For Each pair In body.Split("&"c)
             Dim eq As Integer = pair.IndexOf("="c)
-            If eq > 0 Then form(pair.Substring(0, eq)) = pair.Substring(eq + 1)
+            If eq > 0 Then form(pair.Substring(0, eq)) = WebUtility.UrlDecode(pair.Substring(eq + 1))
         Next
         Dim cut As Integer = form("xdata").IndexOf("@¬")
         Dim meta As String() = form("xdata").Substring(0, cut).Split("*"c)

@@ -72,7 +72,7 @@ Public Class CumulusUpdate
                 End If
             Next
             Dim I As Int32 = UBound(HoldVersionList.ToArray)
-            strAns = HoldVersionList(I).Version
+            If I >= 0 Then strAns = HoldVersionList(I).Version
         End If
 
         Return strAns
@@ -85,12 +85,16 @@ Public Class CumulusUpdate
         Dim webRequest As System.Net.HttpWebRequest
         webRequest = System.Net.HttpWebRequest.Create(myURL)
         Dim webResponse As System.Net.HttpWebResponse
-        webResponse = webRequest.GetResponse()
+        Try
+            webResponse = webRequest.GetResponse()
+        Catch ex As System.Net.WebException
+            Return ""
+        End Try
         Dim receiveStream As System.IO.Stream
         receiveStream = webResponse.GetResponseStream()
-        Dim receiveSR As System.IO.StreamReader
-        receiveSR = New System.IO.StreamReader(receiveStream)
-        objW = receiveSR.ReadToEnd()
+        Using receiveSR As New System.IO.StreamReader(receiveStream)
+            objW = receiveSR.ReadToEnd()
+        End Using
         Return objW
     End Function
     Private Function DownloadFiles(versionCode As String, versionAvailable As String, destinationFolder As String, Optional ByRef lblStatus As Label = Nothing, Optional ByRef frm As Form = Nothing) As String
@@ -144,7 +148,7 @@ Public Class CumulusUpdate
             strFileSource = f.Replace(StringTable.GetText49(), StringTable.GetText50())
             Dim strDecodedContent As String
             strDecodedContent = DecodeFromBase64(File.ReadAllText(f))
-            Dim bytes() As Byte = System.Text.Encoding.Default.GetBytes(strDecodedContent)
+            Dim bytes() As Byte = System.Text.Encoding.GetEncoding(1252).GetBytes(strDecodedContent)
             File.WriteAllBytes(strFileSource, bytes)
             intCounter2 += 1
         Next
@@ -230,9 +234,9 @@ Public Class CumulusUpdate
         webResponse = webRequest.GetResponse()
         Dim receiveStream As System.IO.Stream
         receiveStream = webResponse.GetResponseStream()
-        Dim receiveSR As System.IO.StreamReader
-        receiveSR = New System.IO.StreamReader(receiveStream)
-        objW = receiveSR.ReadToEnd()
+        Using receiveSR As New System.IO.StreamReader(receiveStream)
+            objW = receiveSR.ReadToEnd()
+        End Using
         Return objW
     End Function
 End Class
