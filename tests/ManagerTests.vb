@@ -103,7 +103,7 @@ Public Class ManagerTests
 
     <Fact>
     Public Sub LoginListsTheAccountsAppsOrRefusesAWrongPassword()
-        Assert.Equal({"Login", "Wrong credentials."}, Open("wrong").Seen)
+        Assert.Equal({"Login", "Wrong credentials."}, Open("wr@ng").Seen)
         Assert.Empty(form.txtApp.Items)
 
         Click(form.btnRefresh, Sub(dialog)

@@ -118,7 +118,7 @@ Public Class frmLogin
     End Sub
 
     Function Login(ByVal username As String, ByVal password As String) As String
-        password = HttpUtility.UrlEncode(password)
+        password = WebUtility.UrlEncode(password)
         Dim xBase = "https://updates.example/app/api.php?type=get&dataReq=auth&"
         Dim xParams = "username=" + WebUtility.UrlEncode(username) + "&password=" + password
         Dim xQry = xBase + xParams
