@@ -13,12 +13,12 @@ Public Class CumulusUpdate
     End Structure
 
     Private webpageVersion As String = StringTable.GetText6()
-    Private versionCode As String = StringTable.GetText6()
+    Private appCode As String = StringTable.GetText6()
     Private CumulusZippedPath As String = StringTable.GetText6()
 
     Public Sub New(xcode As String)
         webpageVersion = LookupVersionInFileContent(xcode)
-        versionCode = xcode
+        appCode = xcode
     End Sub
     Public Function returnCurrentWebVersion()
         Return webpageVersion
@@ -32,7 +32,7 @@ Public Class CumulusUpdate
             lblStatus.Text = StringTable.GetText39()
             frm.Refresh()
         End If
-        If webpageVersion = StringTable.GetText6() Or versionCode = StringTable.GetText6() Then
+        If webpageVersion = StringTable.GetText6() Or appCode = StringTable.GetText6() Then
             If lblStatus IsNot Nothing Then
                 lblStatus.Text = strAns
                 frm.Refresh()
@@ -40,17 +40,17 @@ Public Class CumulusUpdate
             Return (strAns & StringTable.GetText40())
         End If
         Try
-            strAns = DownloadFiles(versionCode, webpageVersion, destinationFolder, lblStatus, frm)
+            strAns = DownloadFiles(appCode, webpageVersion, destinationFolder, lblStatus, frm)
         Catch ex As Exception
             strAns = StringTable.GetText41() & ex.ToString
         End Try
 
         Return strAns
     End Function
-    Private Function LookupVersionInFileContent(cpuCode As String) As String
+    Private Function LookupVersionInFileContent(appCode As String) As String
         Dim strAns As String = StringTable.GetText6()
 
-        Dim strFile As String = LoadUpdateRelease(cpuCode)
+        Dim strFile As String = LoadUpdateRelease(appCode)
         If (strFile.Length > 5) Then
             Dim HoldVersionList As List(Of UpdateEntry) = New List(Of UpdateEntry)
             Dim arrRelease As String() = strFile.Split("@"c)
@@ -64,23 +64,23 @@ Public Class CumulusUpdate
                         arrUnique.Add(tempName)
                         Dim myVersion As UpdateEntry = New UpdateEntry
                         myVersion.FileName = arrRDelimited(0)
-                        myVersion.UpdateCode = cpuCode
+                        myVersion.UpdateCode = appCode
                         myVersion.Version = arrRDelimited(2)
                         myVersion.Source = arrRDelimited(1)
                         HoldVersionList.Add(myVersion)
                     End If
                 End If
             Next
-            Dim I As Int32 = UBound(HoldVersionList.ToArray)
+            Dim I As Int32 = HoldVersionList.Count - 1
             If I >= 0 Then strAns = HoldVersionList(I).Version
         End If
 
         Return strAns
     End Function
-    Private Function LoadUpdateRelease(_strPath As String) As String
-        Dim strURL As Object = StringTable.GetText42()
-        Dim strQuery As Object = StringTable.GetText15() & _strPath
-        Dim objW, myURL As Object
+    Private Function LoadUpdateRelease(appCode As String) As String
+        Dim strURL As String = StringTable.GetText42()
+        Dim strQuery As String = StringTable.GetText15() & appCode
+        Dim objW, myURL As String
         myURL = strURL + strQuery
         Dim webRequest As System.Net.HttpWebRequest
         webRequest = System.Net.HttpWebRequest.Create(myURL)
@@ -97,7 +97,7 @@ Public Class CumulusUpdate
         End Using
         Return objW
     End Function
-    Private Function DownloadFiles(versionCode As String, versionAvailable As String, destinationFolder As String, Optional ByRef lblStatus As Label = Nothing, Optional ByRef frm As Form = Nothing) As String
+    Private Function DownloadFiles(appCode As String, versionAvailable As String, destinationFolder As String, Optional ByRef lblStatus As Label = Nothing, Optional ByRef frm As Form = Nothing) As String
 
         Dim tmpDir As String = destinationFolder
         Dim files = Directory.GetFiles(tmpDir, StringTable.GetText43())
@@ -105,7 +105,7 @@ Public Class CumulusUpdate
             My.Computer.FileSystem.DeleteFile(f, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
         Next
 
-        Dim strFile As String = GetUpdateFiles(versionCode, versionAvailable)
+        Dim strFile As String = GetUpdateFiles(appCode, versionAvailable)
 
         Dim arrFile As String() = strFile.Split("@"c)
         Dim strSaveData As String
@@ -116,7 +116,7 @@ Public Class CumulusUpdate
 
             If F.Contains(StringTable.GetText2()) Then
                 If lblStatus IsNot Nothing Then
-                    lblStatus.Text = StringTable.GetText44() & intCounter & StringTable.GetText45() & CInt(arrFile.Count)
+                    lblStatus.Text = StringTable.GetText44() & intCounter & StringTable.GetText45() & arrFile.Count
                     frm.Refresh()
                 End If
                 strSaveData = F.Split("*"c)(0)
@@ -136,7 +136,7 @@ Public Class CumulusUpdate
         Dim intCounter2 As Integer = 1
         For Each f In files2
             If lblStatus IsNot Nothing Then
-                lblStatus.Text = StringTable.GetText48() & intCounter2 & StringTable.GetText45() & CInt(files2.Count)
+                lblStatus.Text = StringTable.GetText48() & intCounter2 & StringTable.GetText45() & files2.Count
                 frm.Refresh()
             End If
             Dim encodedString As String
@@ -144,7 +144,7 @@ Public Class CumulusUpdate
             Dim arrContent As String() = encodedString.Split("|"c)
             File.WriteAllText(f, arrContent(1), Encoding.UTF8)
 
-            Dim strFileSource As Object
+            Dim strFileSource As String
             strFileSource = f.Replace(StringTable.GetText49(), StringTable.GetText50())
             Dim strDecodedContent As String
             strDecodedContent = DecodeFromBase64(File.ReadAllText(f))
@@ -158,8 +158,7 @@ Public Class CumulusUpdate
             frm.Refresh()
         End If
 
-        Dim zipPath As String = tmpDir
-        unzipFile(zipPath)
+        unzipFile(tmpDir)
 
         Return StringTable.GetText1()
     End Function
@@ -170,28 +169,28 @@ Public Class CumulusUpdate
     End Function
     Private Function DecodeFromBase64(strInputString As String) As String
 
-        Dim BinaryData As Object = System.Convert.FromBase64String(strInputString)
+        Dim BinaryData As Byte() = System.Convert.FromBase64String(strInputString)
         Return System.Text.Encoding.UTF8.GetString(BinaryData)
 
     End Function
     Private Function unzipFile(zipPath As String) As Boolean
-        Dim blags As Boolean = False
+        Dim result As Boolean = False
         'create a new filestream needed to open the split zip
         Dim strCurrentFile As String = StringTable.GetText3()
-        Dim zippedFileCompLogName As String() = Directory.GetFiles(zipPath, StringTable.GetText52())
+        Dim zippedFileParts As String() = Directory.GetFiles(zipPath, StringTable.GetText52())
         Dim fs As FileStream = Nothing
-        Dim strcCurrentFile As String = StringTable.GetText3()
-        For Each zFile As String In zippedFileCompLogName
+        Dim strPreviousFile As String = StringTable.GetText3()
+        For Each zFile As String In zippedFileParts
             Dim strFile As String = Path.GetFileNameWithoutExtension(zFile)
             Dim strCpFileName As String = strFile.Substring(0, strFile.IndexOf(Convert.ToChar(StringTable.GetText53())))
             Dim strExtension As String = Path.GetExtension(strFile)
-            If Not strcCurrentFile.Equals(strCpFileName) Then
+            If Not strPreviousFile.Equals(strCpFileName) Then
                 If Not fs Is Nothing Then
                     fs.Flush()
                     fs.Close()
                 End If
                 strCurrentFile = zipPath & StringTable.GetText46() & strCpFileName & strExtension
-                fs = New FileStream(zipPath & StringTable.GetText46() & strCpFileName & strExtension, FileMode.OpenOrCreate, FileAccess.Write)
+                fs = New FileStream(strCurrentFile, FileMode.OpenOrCreate, FileAccess.Write)
             End If
             'counter to track data length after reading
             Dim len As Integer = 0
@@ -214,18 +213,18 @@ Public Class CumulusUpdate
             File.Delete(zFile)
             File.Delete(zFile.Replace(StringTable.GetText50(), StringTable.GetText49()))
             'next input file path
-            strcCurrentFile = strCpFileName
+            strPreviousFile = strCpFileName
         Next
         'close the output file
         fs.Close()
         CumulusZippedPath = strCurrentFile
-        Return blags
+        Return result
     End Function
-    Private Function GetUpdateFiles(_cpuCode As String, _updaterVersion As String) As String
-        Dim strUrl As Object = StringTable.GetText54()
-        Dim urlQuery As Object = StringTable.GetText15() & _cpuCode & StringTable.GetText55() & _updaterVersion
-        Dim myURL As Object
-        Dim objW As Object
+    Private Function GetUpdateFiles(appCode As String, _updaterVersion As String) As String
+        Dim strUrl As String = StringTable.GetText54()
+        Dim urlQuery As String = StringTable.GetText15() & appCode & StringTable.GetText55() & _updaterVersion
+        Dim myURL As String
+        Dim objW As String
 
         myURL = strUrl + urlQuery
         Dim webRequest As System.Net.HttpWebRequest
