@@ -9,8 +9,8 @@ Public Class Form1
     End Structure
     Dim xmetadata = ""
     Dim Packets As New List(Of String)
-    Dim rootDir As String = Application.StartupPath & ""
-    Dim buildDir As String = Application.StartupPath & ""
+    Dim rootDir As String = Application.StartupPath
+    Dim buildDir As String = Application.StartupPath
     Dim boolUpdating As Boolean
 
     Public Sub New()
@@ -31,12 +31,12 @@ Public Class Form1
                     Dim startInfo = New ProcessStartInfo
                     startInfo.FileName = Application.StartupPath & "\Closer.bat"
 
-                    Dim str_a As String = updater.returnZipFilePath() 'installer file path
-                    Dim str_b As String = Application.StartupPath  'temp_folder
-                    Dim str_c As String = Application.StartupPath & "\MadreRunner.exe" 'filepath to the runner
-                    Dim str_d As String = "MadreRunner.exe"  ' name of the runner file to delete
+                    Dim installerPath As String = updater.returnZipFilePath()
+                    Dim tempFolder As String = Application.StartupPath
+                    Dim runnerPath As String = Application.StartupPath & "\MadreRunner.exe"
+                    Dim runnerName As String = "MadreRunner.exe"  ' name of the runner file to delete
 
-                    startInfo.Arguments = """" & str_a & """" & " " & """" & str_b & """" & " " & """" & str_c & """" & " " & """" & str_d & """" & " " & """" & webVersion & """"
+                    startInfo.Arguments = """" & installerPath & """" & " " & """" & tempFolder & """" & " " & """" & runnerPath & """" & " " & """" & runnerName & """" & " " & """" & webVersion & """"
                     Process.Start(startInfo)
 
                     End
@@ -73,7 +73,6 @@ Public Class Form1
             Return filSize
         End If
         xlength = My.Computer.FileSystem.GetFileInfo(TheFile).Length
-        Dim Obytes As String = ""
         Try
             Select Case xlength
                 Case Is >= 1099511627776
@@ -120,10 +119,8 @@ Public Class Form1
             Dim fs As New FileStream(SourceFile, FileMode.Open, FileAccess.Read)
             Dim ChunkSize As Integer = Math.Ceiling((fs.Length / nNoofFiles))
             Dim data As Byte()
-            Dim i As Integer = 0
             Dim lBytesRead As Integer = 0
             Dim iter As Integer
-            Dim nBytesToRead As Integer
             Dim Extension As String
             For iter = 0 To nNoofFiles - 1
                 lblStatus.Text = "Publishing Packet " & (iter + 1) & " of " & nNoofFiles
@@ -132,16 +129,13 @@ Public Class Form1
                 Dim strFilename As String = Path.GetFileNameWithoutExtension(SourceFile)
                 Extension = Path.GetExtension(SourceFile)
 
-                nBytesToRead = 0
                 data = New Byte(ChunkSize - 1) {}
                 lBytesRead = fs.Read(data, 0, ChunkSize)
-
-                i = 0
 
                 If lBytesRead > 0 Then
                     xmetadata = SharedParams.currApp.xcode & "*" & lblNewVer.Text & "*" & strFilename & "*" & iter.ToString.PadLeft(5, "0") & Extension & "@"
                     Strdata = xmetadata & "¬" & Base64Encode(System.Text.Encoding.GetEncoding(1252).GetString(data, 0, lBytesRead))
-                    Dim strFilenamenoMetadata = strFilename & "¬" & iter.ToString.PadLeft(3, "0") & Extension.ToString
+                    Dim strFilenamenoMetadata = strFilename & "¬" & iter.ToString.PadLeft(3, "0") & Extension
                     Packets.Add(strFilenamenoMetadata)
 
                     File.WriteAllText(Path.GetDirectoryName(SourceFile) & "\" & strFilename & "¬" & iter.ToString.PadLeft(5, "0") & Extension & ".cdxf", Strdata, System.Text.Encoding.UTF8)
@@ -156,7 +150,7 @@ Public Class Form1
         Return SplitFile
 
     End Function
-    Private Function PushAppData_Json(appid As String, xdata As String, isactive As String) As String
+    Private Function PushAppData(appid As String, xdata As String, isactive As String) As String
         Dim request As Net.HttpWebRequest = Net.WebRequest.Create("http://updates.example/products/updates/update.php?action=push")
         request.ContentType = "application/x-www-form-urlencoded"
         request.Method = "POST"
@@ -170,7 +164,7 @@ Public Class Form1
         Dim response As Net.HttpWebResponse = request.GetResponse()
 
         Using sr = New StreamReader(response.GetResponseStream)
-            PushAppData_Json = sr.ReadToEnd
+            PushAppData = sr.ReadToEnd
         End Using
 
     End Function
@@ -241,14 +235,14 @@ Public Class Form1
                     startInfo.FileName = Application.StartupPath & "\Closer.bat"
 
 
-                    Dim str_a As String = updater.returnZipFilePath() 'installer file path
-                    Dim str_b As String = Application.StartupPath  'temp_folder
-                    Dim str_c As String = Application.StartupPath & "\Build\" & txtApp.Text ' folder to delete.
-                    Dim str_d As String = Application.StartupPath & "\MadreRunner.exe" 'filepath to rundll.exe, if it is in the tempdirectory
-                    Dim str_e As String = "MadreRunner.exe"  ' name of rundll file to delete, will be different if it's still in the client apps directory or not.
-                    ' str_f = product version to launch.
+                    Dim installerPath As String = updater.returnZipFilePath()
+                    Dim tempFolder As String = Application.StartupPath
+                    Dim folderToDelete As String = Application.StartupPath & "\Build\" & txtApp.Text
+                    Dim runnerPath As String = Application.StartupPath & "\MadreRunner.exe" ' if it is in the temp folder
+                    Dim runnerName As String = "MadreRunner.exe"  ' name of the runner file to delete, will be different if it's still in the client apps directory or not.
+                    ' then the product version to launch.
 
-                    startInfo.Arguments = """" & str_a & """" & " " & """" & str_b & """" & " " & """" & str_c & """" & " " & """" & str_d & """" & " " & """" & str_e & """" & " " & """" & lblVersion.Text & """"
+                    startInfo.Arguments = """" & installerPath & """" & " " & """" & tempFolder & """" & " " & """" & folderToDelete & """" & " " & """" & runnerPath & """" & " " & """" & runnerName & """" & " " & """" & lblVersion.Text & """"
                     Process.Start(startInfo)
 
                     Me.Close()
@@ -338,9 +332,8 @@ Public Class Form1
         End Try
     End Sub
 
-    Public Function MergeFile(ByVal inputfoldername1 As String) As Boolean
+    Public Function MergeFile(ByVal inputfoldername As String) As Boolean
         MergeFile = False
-        Dim outputfilename As String = ""
         Dim inputfilelist() As String
         Dim oldoutputfilename As String = ""
         Dim sourcefilename As String
@@ -351,7 +344,7 @@ Public Class Form1
 
         Dim finalfile As FileStream = Nothing
 
-        inputfilelist = Directory.GetFiles(inputfoldername1, "*.cdxf")
+        inputfilelist = Directory.GetFiles(inputfoldername, "*.cdxf")
         Array.Sort(inputfilelist)
 
         For Each s As String In inputfilelist
@@ -368,8 +361,8 @@ Public Class Form1
                     finalfile.Close()
                 End If
 
-                finalfilename = inputfoldername1 & "\" & sourceoutputfilename & sourceextension
-                finalfile = New FileStream(inputfoldername1 & "\" & sourceoutputfilename & sourceextension, FileMode.OpenOrCreate, FileAccess.Write)
+                finalfilename = inputfoldername & "\" & sourceoutputfilename & sourceextension
+                finalfile = New FileStream(finalfilename, FileMode.OpenOrCreate, FileAccess.Write)
             End If
 
             Dim byteread As Integer = 0
@@ -548,19 +541,19 @@ Public Class Form1
                 My.Computer.FileSystem.DeleteFile(lblStatus.Text)
             End If
             System.IO.Compression.ZipFile.CreateFromDirectory(rootDir, lblStatus.Text)
-            Dim z = GetFileSize(lblStatus.Text)
+            Dim zipSize = GetFileSize(lblStatus.Text)
             Dim packetCount As Integer
-            If z.strType = "GB" Or z.strType = "TB" Then
-                MsgBox("File size is too large to upload to server. Current size after compression of new version is: " & z.dblsize & z.strType & ". Please split and re-upload the file.", MsgBoxStyle.Critical, "Oh no")
+            If zipSize.strType = "GB" Or zipSize.strType = "TB" Then
+                MsgBox("File size is too large to upload to server. Current size after compression of new version is: " & zipSize.dblsize & zipSize.strType & ". Please split and re-upload the file.", MsgBoxStyle.Critical, "Oh no")
                 gbAppStruct.Enabled = True
                 pnlApp.Enabled = True
                 pnlAccount.Enabled = True
                 TabPage2.Enabled = True
                 Exit Sub
 
-            ElseIf z.strType = "MB" Then
-                If (z.dblsize > 50) Then
-                    MsgBox("File size is too large to upload to server. Current size after compression of new version is: " & z.dblsize & z.strType & ". Please split and re-upload the file.", MsgBoxStyle.Critical, "Oh no")
+            ElseIf zipSize.strType = "MB" Then
+                If (zipSize.dblsize > 50) Then
+                    MsgBox("File size is too large to upload to server. Current size after compression of new version is: " & zipSize.dblsize & zipSize.strType & ". Please split and re-upload the file.", MsgBoxStyle.Critical, "Oh no")
                     gbAppStruct.Enabled = True
                     pnlApp.Enabled = True
                     pnlAccount.Enabled = True
@@ -571,13 +564,13 @@ Public Class Form1
             End If
 
 
-            If z.strType = "MB" Then
-                packetCount = Math.Ceiling(z.dblsize / 0.5)
+            If zipSize.strType = "MB" Then
+                packetCount = Math.Ceiling(zipSize.dblsize / 0.5)
             End If
-            If z.strType = "KB" Then
-                packetCount = Math.Ceiling(z.dblsize / 500)
+            If zipSize.strType = "KB" Then
+                packetCount = Math.Ceiling(zipSize.dblsize / 500)
             End If
-            If z.strType = "Bytes" Then
+            If zipSize.strType = "Bytes" Then
                 packetCount = 1
             End If
 
@@ -595,7 +588,7 @@ Public Class Form1
                 Me.Refresh()
 
                 Dim xdata = File.ReadAllText(s)
-                Dim strResult = PushAppData_Json(sourceApp.xcode, xdata, "true")
+                PushAppData(sourceApp.xcode, xdata, "true")
                 i = i + 1
             Next
 
@@ -655,9 +648,9 @@ Public Class Form1
             File.WriteAllText(entry, contentParts(1), System.Text.Encoding.UTF8)
             Dim newFilePath = entry.Replace(".cdxf", "")
             Dim fileContents = Base64Decode(File.ReadAllText(entry))
-            Dim x() As Byte
-            x = System.Text.Encoding.GetEncoding(1252).GetBytes(fileContents)
-            File.WriteAllBytes(newFilePath, x)
+            Dim bytes() As Byte
+            bytes = System.Text.Encoding.GetEncoding(1252).GetBytes(fileContents)
+            File.WriteAllBytes(newFilePath, bytes)
             i = i + 1
         Next
         lblStatus.Text = buildDir & "\" & txtApp.Text & "\" & txtApp.Text & "_patch.zip"
