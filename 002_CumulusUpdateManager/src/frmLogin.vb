@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports System.IO
 Imports System.Net
-Imports System.Web
 
 Public Class frmLogin
     Sub New(xAuto As Boolean)
@@ -123,18 +122,16 @@ Public Class frmLogin
         Dim xParams = "username=" + WebUtility.UrlEncode(username) + "&password=" + password
         Dim xQry = xBase + xParams
         Dim request As HttpWebRequest = CType(System.Net.WebRequest.Create(xQry), HttpWebRequest)
-        Dim responce As HttpWebResponse
+        Dim response As HttpWebResponse
         Try
-            responce = CType(request.GetResponse(), HttpWebResponse)
+            response = CType(request.GetResponse(), HttpWebResponse)
         Catch ex As WebException
             MsgBox(ex.Message)
             Return ""
         End Try
-        Dim dataStream As Stream = responce.GetResponseStream()
+        Dim dataStream As Stream = response.GetResponseStream()
         Using reader As New StreamReader(dataStream)
-            Dim xReturn As String = reader.ReadToEnd()
-
-            Return xReturn
+            Return reader.ReadToEnd()
         End Using
 
     End Function
@@ -143,12 +140,10 @@ Public Class frmLogin
         Dim xParams = "&dataReq=applist&username=" + WebUtility.UrlEncode(username)
         Dim xQry = xBase + xParams
         Dim request As HttpWebRequest = CType(System.Net.WebRequest.Create(xQry), HttpWebRequest)
-        Dim responce As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
-        Dim dataStream As Stream = responce.GetResponseStream()
+        Dim response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
+        Dim dataStream As Stream = response.GetResponseStream()
         Using reader As New StreamReader(dataStream)
-            Dim xReturn As String = reader.ReadToEnd()
-
-            Return xReturn
+            Return reader.ReadToEnd()
         End Using
     End Function
 
